@@ -580,7 +580,7 @@ Public Class Form2
         Button1.Enabled = False
         Try
             th.Abort()
-            While th.ThreadState <> System.Threading.ThreadState.Stopped
+            While th.IsAlive
                 Application.DoEvents()
                 Thread.Sleep(1)
             End While
@@ -607,7 +607,22 @@ Public Class Form2
         Application.Exit()
     End Sub
 
-    Private Sub Form2_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        e.Cancel = True
+    Private Sub Form2_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+        End If
+    End Sub
+
+    'ワーカースレッドからの Hide/Show/Activate はフォームのスレッドで実行する
+    Private Shadows Sub Hide()
+        Invoke(New MethodInvoker(AddressOf MyBase.Hide))
+    End Sub
+
+    Private Shadows Sub Show()
+        Invoke(New MethodInvoker(AddressOf MyBase.Show))
+    End Sub
+
+    Private Shadows Sub Activate()
+        Invoke(New MethodInvoker(AddressOf MyBase.Activate))
     End Sub
 End Class

@@ -47,6 +47,7 @@ Module Module1
         'コマンドライン引数から処理対象のファイルを受け取る
         FileCount1 = CmdArgs.Length
         If FileCount1 = 0 Then
+            mutexObject.ReleaseMutex()
             mutexObject.Close()
             MsgBox("処理するファイルが指定されていません。" & vbNewLine & _
                    "ファイルを EncSecure にドラッグ＆ドロップしてください。", MsgBoxStyle.Exclamation, "EncSecure")
@@ -67,6 +68,7 @@ Module Module1
         If KeyForm.ShowDialog() = DialogResult.OK Then
             Application.Run(New Form2)
         End If
+        mutexObject.ReleaseMutex()
         mutexObject.Close()
     End Sub
 End Module

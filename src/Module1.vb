@@ -35,13 +35,13 @@ Module Module1
 
         '設定を読み込む
         Dim Settings = ConfigurationManager.AppSettings
-        SecuLevel = Val(Settings("SecuLevel"))
-        Option1 = Settings("Option1") = "True"
-        Option2 = Settings("Option2") = "True"
-        Option3 = Settings("Option3") = "True"
-        Option5 = Settings("Option5") = "True"
-        Option6 = Settings("Option6") = "True"
-        Option7 = Settings("Option7") = "True"
+        SecuLevel = CInt(Settings("SecuLevel"))
+        Option1 = CBool(Settings("Option1"))
+        Option2 = CBool(Settings("Option2"))
+        Option3 = CBool(Settings("Option3"))
+        Option5 = CBool(Settings("Option5"))
+        Option6 = CBool(Settings("Option6"))
+        Option7 = CBool(Settings("Option7"))
         ProDeleterPath = Settings("ProDeleterPath")
 
         'コマンドライン引数から処理対象のファイルを受け取る

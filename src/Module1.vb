@@ -54,12 +54,10 @@ Module Module1
             Exit Sub
         End If
         ReDim File(FileCount1)
-        FilePath = ""
         For FileCount2 As Integer = 1 To FileCount1
             File(FileCount2) = Path.GetFullPath(CmdArgs(FileCount2 - 1))
-            FilePath = FilePath & " """ & File(FileCount2) & """"
         Next
-        FilePath = FilePath.Substring(1)
+        FilePath = """" & String.Join(""" """, File, 1, FileCount1) & """"
 
         '暗号化ファイル (.esa) なら復号化する
         EncOrDec = Path.GetExtension(File(1)) <> ".esa"

@@ -4,7 +4,6 @@ Imports System.Threading
 Friend Class Answer
     'Mono では Application.Exit の終了通知が最初の UI スレッドに届くため、全ての実行を同じスレッドで行う
     Private Shared ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
-    Private Shared ReadOnly UiThread As Thread = StartUiThread()
     Private Shared Stuck As Boolean   '終わらないプログラムが UI スレッドを塞いでいる
 
     Private ReadOnly Steps As Queue(Of Action(Of Form))
@@ -16,15 +15,14 @@ Friend Class Answer
         Timer1.Start()
     End Sub
 
-    Private Shared Function StartUiThread() As Thread
-        Dim th As New Thread(Sub()
-                                 For Each Job As Action In Work.GetConsumingEnumerable()
-                                     Job()
-                                 Next
-                             End Sub) With {.IsBackground = True}
-        th.Start()
-        Return th
-    End Function
+    Shared Sub New()
+        Dim UiThread As New Thread(Sub()
+                                       For Each Job As Action In Work.GetConsumingEnumerable()
+                                           Job()
+                                       Next
+                                   End Sub) With {.IsBackground = True}
+        UiThread.Start()
+    End Sub
 
     'Program を動かし、操作したフォームの型名を返す
     Public Shared Function Run(ByVal Program As Action, ByVal ParamArray Steps() As Action(Of Form)) As List(Of String)

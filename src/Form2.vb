@@ -17,9 +17,9 @@ Public Class Form2
     Private Sub MainProcess()
         If EncOrDec Then
             For FileCount2 = 1 To FileCount1
-                Me.Text = "EncSecure 暗号化処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"
-                ProgressBar1.Value = 0
-                Label1.Text = "0%"
+                Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 暗号化処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
+                Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
+                Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
 
                 If Not System.IO.File.Exists(File(FileCount2)) Then
                     Me.Hide()
@@ -29,7 +29,7 @@ Public Class Form2
                     End
                 End If
 
-                If File(FileCount2).Length > 255 Then
+                If File(FileCount2).Length > 255 Or Encoding.UTF8.GetByteCount(Path.GetFileName(File(FileCount2))) > 255 Then
                     Me.Hide()
                     mutexObject.Close()
                     MsgBox("ファイルパスが長過ぎるため処理できません。" & vbNewLine & _
@@ -94,9 +94,9 @@ Public Class Form2
                         Progress = Int(ReadTotal / (TotalBytes - 1) * 100)
                         If Progress > ProgressBar1.Value Then
                             If Progress < 101 Then
-                                ProgressBar1.Value = Progress
+                                Invoke(New MethodInvoker(Sub() ProgressBar1.Value = Progress))
                             End If
-                            Label1.Text = ProgressBar1.Value & "%"
+                            Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                         End If
                         ReadTotal += 1024
                     Loop While readBytes > 0
@@ -107,8 +107,8 @@ Public Class Form2
                     cs = Nothing
                     fsIn = Nothing
                     fsOut = Nothing
-                    ProgressBar1.Value = 100
-                    Label1.Text = "100%"
+                    Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                    Invoke(New MethodInvoker(Sub() Label1.Text = "100%"))
                     Thread.Sleep(100)
                 Catch ex As ThreadAbortException
                     Exit Sub
@@ -129,8 +129,8 @@ Public Class Form2
                         Dim bytes(2047) As Byte
                         Dim writebytes As Long
                         For FileCount2 = 1 To FileCount1
-                            ProgressBar1.Value = 0
-                            Label1.Text = "0%"
+                            Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
+                            Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
                             OutFileName = File(FileCount2)
                             If Not System.IO.File.Exists(File(FileCount2)) Then
                                 Me.Hide()
@@ -161,7 +161,7 @@ Public Class Form2
                                 End Try
                             Loop
 
-                            Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"
+                            Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
                             writebytes = 0
                             Dim TotalBytes As Long
 
@@ -171,15 +171,15 @@ Public Class Form2
                                 writebytes += 2048
                                 If TotalBytes > ProgressBar1.Value Then
                                     If TotalBytes < 101 Then
-                                        ProgressBar1.Value = TotalBytes
+                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = TotalBytes))
                                     End If
-                                    Label1.Text = ProgressBar1.Value & "%"
+                                    Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                                 End If
                             Loop
                             fsOut.Write(bytes, 0, FileLength - writebytes)
                             fsOut.Close()
-                            ProgressBar1.Value = 100
-                            Label1.Text = "100%"
+                            Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                            Invoke(New MethodInvoker(Sub() Label1.Text = "100%"))
                             Thread.Sleep(200)
                         Next
 
@@ -238,8 +238,8 @@ Public Class Form2
                             End If
                             System.IO.File.Delete(Path.GetDirectoryName(File(FileCount2)) & "\" & FileName)
                         Next
-                        ProgressBar1.Value = 100
-                        Label1.Text = ProgressBar1.Value & "%"
+                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                        Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                         Thread.Sleep(100)
                     Else
                         Try
@@ -273,7 +273,7 @@ Public Class Form2
                                    "元のファイルを削除せずに処理を終了します。", MsgBoxStyle.Exclamation, "EncSecure")
                             End
                         End Try
-                        Application.Exit()
+                        Invoke(New MethodInvoker(AddressOf Application.Exit))
                         Exit Sub
                     End If
                 Else
@@ -293,9 +293,9 @@ Public Class Form2
             End If
         Else
             For FileCount2 = 1 To FileCount1
-                Me.Text = "EncSecure 復号化処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"
-                ProgressBar1.Value = 0
-                Label1.Text = "0%"
+                Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 復号化処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
+                Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
+                Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
 
                 If Not System.IO.File.Exists(File(FileCount2)) Then
                     Me.Hide()
@@ -357,9 +357,9 @@ Public Class Form2
                         Progress = Int(ReadTotal / (TotalBytes - 1) * 100)
                         If Progress > ProgressBar1.Value Then
                             If Progress < 101 Then
-                                ProgressBar1.Value = Progress
+                                Invoke(New MethodInvoker(Sub() ProgressBar1.Value = Progress))
                             End If
-                            Label1.Text = ProgressBar1.Value & "%"
+                            Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                         End If
                         ReadTotal += 1024
                     Loop While readBytes > 0
@@ -370,8 +370,8 @@ Public Class Form2
                     cs = Nothing
                     fsIn = Nothing
                     fsOut = Nothing
-                    ProgressBar1.Value = 100
-                    Label1.Text = "100%"
+                    Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                    Invoke(New MethodInvoker(Sub() Label1.Text = "100%"))
                     Thread.Sleep(100)
                 Catch ex As ThreadAbortException
                     Exit Sub
@@ -408,8 +408,8 @@ Public Class Form2
                         Dim bytes(2047) As Byte
                         Dim writebytes As Long
                         For FileCount2 = 1 To FileCount1
-                            ProgressBar1.Value = 0
-                            Label1.Text = "0%"
+                            Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
+                            Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
                             OutFileName = File(FileCount2)
                             If Not System.IO.File.Exists(File(FileCount2)) Then
                                 Me.Hide()
@@ -440,11 +440,11 @@ Public Class Form2
                                 End Try
                             Loop
 
-                            Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"
+                            Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
                             writebytes = 0
                             Dim TotalBytes As Long
-                            ProgressBar1.Value = 0
-                            Label1.Text = "0%"
+                            Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
+                            Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
 
                             Do Until (writebytes + 2048) >= FileLength
                                 fsOut.Write(bytes, 0, bytes.Length)
@@ -452,15 +452,15 @@ Public Class Form2
                                 writebytes += 2048
                                 If TotalBytes > ProgressBar1.Value Then
                                     If TotalBytes < 101 Then
-                                        ProgressBar1.Value = TotalBytes
+                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = TotalBytes))
                                     End If
-                                    Label1.Text = ProgressBar1.Value & "%"
+                                    Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                                 End If
                             Loop
                             fsOut.Write(bytes, 0, FileLength - writebytes)
                             fsOut.Close()
-                            ProgressBar1.Value = 100
-                            Label1.Text = "100%"
+                            Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                            Invoke(New MethodInvoker(Sub() Label1.Text = "100%"))
                             Thread.Sleep(200)
                         Next
 
@@ -519,8 +519,8 @@ Public Class Form2
                             End If
                             System.IO.File.Delete(Path.GetDirectoryName(File(FileCount2)) & "\" & FileName)
                         Next
-                        ProgressBar1.Value = 100
-                        Label1.Text = ProgressBar1.Value & "%"
+                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 100))
+                        Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                         Thread.Sleep(100)
                     Else
                         Try
@@ -554,7 +554,7 @@ Public Class Form2
                                    "元のファイルを削除せずに処理を終了します。", MsgBoxStyle.Exclamation, "EncSecure")
                             End
                         End Try
-                        Application.Exit()
+                        Invoke(New MethodInvoker(AddressOf Application.Exit))
                         Exit Sub
                     End If
                 Else
@@ -573,7 +573,7 @@ Public Class Form2
                 End If
             End If
         End If
-        Application.Exit()
+        Invoke(New MethodInvoker(AddressOf Application.Exit))
     End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
@@ -594,7 +594,7 @@ Public Class Form2
                 (Not EncOrDec And Path.GetExtension(OutFileName) <> ".esa") Then
                 SetAttr(OutFileName, vbNormal)
                 System.IO.File.Delete(OutFileName)
-            ElseIf (EncOrDec And Path.GetExtension(OutFileName) <> ".esa") Or _
+            ElseIf (EncOrDec And Path.GetExtension(OutFileName) <> ".esa" And OutFileName <> "") Or _
                 (Not EncOrDec And Path.GetExtension(OutFileName) = ".esa") Then
                 For FileCount1 = 1 To FileCount2
                     SetAttr(File(FileCount1), vbNormal)

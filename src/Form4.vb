@@ -337,11 +337,18 @@ Public Class Form4
             '※ ファイルが大きい場合、読み込みに時間がかかることがあります。
             Me.Enabled = False
 
-            Dim FSt As New System.IO.FileStream(TextBox2.Text,
-            System.IO.FileMode.Open, System.IO.FileAccess.Read)
+            Try
+                Using FSt As New System.IO.FileStream(TextBox2.Text,
+                System.IO.FileMode.Open, System.IO.FileAccess.Read)
 
-            EncKey = sha256.ComputeHash(FSt)   'SHA-256 に変換 (生成された EncKey の値)
-            FSt.Close()
+                    EncKey = sha256.ComputeHash(FSt)   'SHA-256 に変換 (生成された EncKey の値)
+                End Using
+            Catch
+                Me.Enabled = True
+                Caution("指定されたキーファイルを読み込めません。")
+                Button1.Focus()
+                Exit Sub
+            End Try
         End If
 
         'Form3に OK を返す

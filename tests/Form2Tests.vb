@@ -32,6 +32,14 @@ Public Class Form2Tests
         End Using
         Assert.Equal({"Form2"}, Process(True, {Big}, Sub(f) CType(f, Form2).Button1.PerformClick()))
         Assert.Equal({"a.txt", "b.txt", "big.bin"}, FilesLeft())
+
+        '出力ファイル名が決まる前のキャンセルでは元のファイルを残す
+        Answer.Run(Sub()
+                       Dim Early As New Form2
+                       AddHandler Early.Load, Sub() Early.Button1.PerformClick()
+                       Application.Run(Early)
+                   End Sub)
+        Assert.Equal({"a.txt", "b.txt", "big.bin"}, FilesLeft())
     End Sub
 
     <Fact>

@@ -273,7 +273,7 @@ Public Class Form2
                                    "元のファイルを削除せずに処理を終了します。", MsgBoxStyle.Exclamation, "EncSecure")
                             End
                         End Try
-                        Invoke(New MethodInvoker(AddressOf Application.Exit))
+                        Application.Exit()
                         Exit Sub
                     End If
                 Else
@@ -554,7 +554,7 @@ Public Class Form2
                                    "元のファイルを削除せずに処理を終了します。", MsgBoxStyle.Exclamation, "EncSecure")
                             End
                         End Try
-                        Invoke(New MethodInvoker(AddressOf Application.Exit))
+                        Application.Exit()
                         Exit Sub
                     End If
                 Else
@@ -573,7 +573,7 @@ Public Class Form2
                 End If
             End If
         End If
-        Invoke(New MethodInvoker(AddressOf Application.Exit))
+        Application.Exit()
     End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click

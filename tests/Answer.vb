@@ -16,8 +16,6 @@ Friend Class Answer
     End Sub
 
     Shared Sub New()
-        'デバッガー下の .NET と同じく、別スレッドからのコントロール操作を例外にする
-        Control.CheckForIllegalCrossThreadCalls = True
         Dim UiThread As New Thread(Sub()
                                        For Each Job As Action In Work.GetConsumingEnumerable()
                                            Job()

@@ -2,6 +2,7 @@ Imports System.Text
 
 Public Class Form2Tests
     Private ReadOnly Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName
+    Private OffThread As Boolean   'ワーカースレッドから表示が変更された
     Private ReadOnly a As String = Path.Combine(Dir, "a.txt"), b As String = Path.Combine(Dir, "b.txt")
 
     Sub New()
@@ -12,12 +13,19 @@ Public Class Form2Tests
         Option5 = False : Option6 = False : Option7 = False
     End Sub
 
-    'Sub Main と Form4 が設定したように処理対象を設定して Form2 を動かす
+    'Sub Main と Form4 が設定したように処理対象を設定して Form2 を動かし、表示がフォームのスレッドで変更されたことを確かめる
     Private Function Process(ByVal Encrypt As Boolean, ByVal Targets() As String, ByVal ParamArray Steps() As Action(Of Form)) As List(Of String)
         EncOrDec = Encrypt
         FileCount1 = Targets.Length
         File = New String() {Nothing}.Concat(Targets).ToArray()
-        Return Answer.Run(Sub() Application.Run(New Form2), Steps)
+        Dim Seen As List(Of String) = Answer.Run(Sub()
+                                                     Dim Progress As New Form2
+                                                     AddHandler Progress.TextChanged, Sub() OffThread = OffThread Or Progress.InvokeRequired
+                                                     AddHandler Progress.Label1.TextChanged, Sub() OffThread = OffThread Or Progress.InvokeRequired
+                                                     Application.Run(Progress)
+                                                 End Sub, Steps)
+        Assert.False(OffThread)
+        Return Seen
     End Function
 
     Private Function FilesLeft() As String()

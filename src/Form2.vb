@@ -163,15 +163,15 @@ Public Class Form2
 
                             Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
                             writebytes = 0
-                            Dim TotalBytes As Long
+                            Dim Progress As Long
 
                             Do Until (writebytes + 2048) >= FileLength
                                 fsOut.Write(bytes, 0, bytes.Length)
-                                TotalBytes = Int(writebytes / (FileLength - 1) * 100)
+                                Progress = Int(writebytes / (FileLength - 1) * 100)
                                 writebytes += 2048
-                                If TotalBytes > ProgressBar1.Value Then
-                                    If TotalBytes < 101 Then
-                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = TotalBytes))
+                                If Progress > ProgressBar1.Value Then
+                                    If Progress < 101 Then
+                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = Progress))
                                     End If
                                     Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                                 End If
@@ -442,17 +442,17 @@ Public Class Form2
 
                             Invoke(New MethodInvoker(Sub() Me.Text = "EncSecure 復元防止処理進捗状況（ " & FileCount2 & "/" & FileCount1 & " ）"))
                             writebytes = 0
-                            Dim TotalBytes As Long
+                            Dim Progress As Long
                             Invoke(New MethodInvoker(Sub() ProgressBar1.Value = 0))
                             Invoke(New MethodInvoker(Sub() Label1.Text = "0%"))
 
                             Do Until (writebytes + 2048) >= FileLength
                                 fsOut.Write(bytes, 0, bytes.Length)
-                                TotalBytes = Int(writebytes / (FileLength - 1) * 100)
+                                Progress = Int(writebytes / (FileLength - 1) * 100)
                                 writebytes += 2048
-                                If TotalBytes > ProgressBar1.Value Then
-                                    If TotalBytes < 101 Then
-                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = TotalBytes))
+                                If Progress > ProgressBar1.Value Then
+                                    If Progress < 101 Then
+                                        Invoke(New MethodInvoker(Sub() ProgressBar1.Value = Progress))
                                     End If
                                     Invoke(New MethodInvoker(Sub() Label1.Text = ProgressBar1.Value & "%"))
                                 End If

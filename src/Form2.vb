@@ -141,8 +141,7 @@ Public Class Form2
                             End If
                             SetAttr(File(FileCount2), vbNormal)
 
-                            Dim FileSize As New FileInfo(File(FileCount2))
-                            Dim FileLength As Long = FileSize.Length
+                            Dim FileLength As Long = New FileInfo(File(FileCount2)).Length
                             Do
                                 Try
                                     fsOut = New FileStream(File(FileCount2), FileMode.Open, FileAccess.Write)
@@ -243,8 +242,7 @@ Public Class Form2
                         Thread.Sleep(100)
                     Else
                         Try
-                            Dim fsin As New FileInfo(ProDeleterPath)
-                            If fsin.Length > 199999 Then
+                            If New FileInfo(ProDeleterPath).Length > 199999 Then
                                 Error 1
                             End If
                             Dim fs As New FileStream(ProDeleterPath, FileMode.Open, FileAccess.Read)
@@ -341,9 +339,8 @@ Public Class Form2
 
                     fsOut = New FileStream(OutFileName, FileMode.Create, FileAccess.Write)
                     Dim data(1023) As Byte
-                    Dim fi As New FileInfo(File(FileCount2))
                     Dim readBytes As Integer
-                    Dim TotalBytes As Long = fi.Length - FileNameLength
+                    Dim TotalBytes As Long = New FileInfo(File(FileCount2)).Length - FileNameLength
                     Dim ReadTotal As Long
                     Dim Progress As Integer
                     ReadTotal = 0
@@ -420,8 +417,7 @@ Public Class Form2
                             End If
                             SetAttr(File(FileCount2), vbNormal)
 
-                            Dim FileSize As New FileInfo(File(FileCount2))
-                            Dim FileLength As Long = FileSize.Length
+                            Dim FileLength As Long = New FileInfo(File(FileCount2)).Length
                             Do
                                 Try
                                     fsOut = New FileStream(File(FileCount2), FileMode.Open, FileAccess.Write)
@@ -524,8 +520,7 @@ Public Class Form2
                         Thread.Sleep(100)
                     Else
                         Try
-                            Dim fsin As New FileInfo(ProDeleterPath)
-                            If fsin.Length > 199999 Then
+                            If New FileInfo(ProDeleterPath).Length > 199999 Then
                                 Error 1
                             End If
                             Dim fs As New FileStream(ProDeleterPath, FileMode.Open, FileAccess.Read)

@@ -321,13 +321,13 @@ Public Class Form4
             End If
 
             'キーファイルの容量が10MB以下かチェック
-            Dim codes As New System.IO.FileInfo(TextBox2.Text)
-            If codes.Length > 10485760 Then
+            Dim KeyFileInfo As New System.IO.FileInfo(TextBox2.Text)
+            If KeyFileInfo.Length > 10485760 Then
                 Caution("指定することができるキーファイルの容量は 10MB までです。")
                 Button1.Focus()
                 Exit Sub
             End If
-            If codes.Length < 16 And EncOrDec = True Then
+            If KeyFileInfo.Length < 16 And EncOrDec = True Then
                 Caution("指定することができるキーファイルの容量は 16 バイト以上です。")
                 Button1.Focus()
                 Exit Sub

@@ -31,7 +31,7 @@ Public Class Form4
 
     Private Sub TextBox_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox1.KeyPress, TextBox2.KeyPress
         'テキストボックスで Enter キーを押すと Button2 (OK)を押したことにする
-        If e.KeyChar = Chr(&HD) Then
+        If e.KeyChar = ChrW(Keys.Enter) Then
             e.Handled = True
             Button2.PerformClick()
         End If
@@ -52,7 +52,7 @@ Public Class Form4
     Private Sub Caution(ByVal msg As String)
         TextBox1.Clear()
         TextBox2.Clear()
-        MsgBox(msg, 48, "EncSecure")
+        MsgBox(msg, MsgBoxStyle.Exclamation, "EncSecure")
         Timer1.Stop()
         'タイマーカウントリセット
         TimerCount = 0
@@ -394,7 +394,7 @@ Public Class Form4
         If FileCount2 <= FileCount1 Then
             e.Cancel = True
             MsgBox("処理対象と同じファイルを" & vbCrLf &
-            "キーファイルとして指定することはできません。", 48, "EncSecure")
+            "キーファイルとして指定することはできません。", MsgBoxStyle.Exclamation, "EncSecure")
             Exit Sub
         End If
 

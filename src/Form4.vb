@@ -438,7 +438,7 @@ Public Class Form4
         End If
     End Sub
 
-    Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox2.TextChanged, TextBox1.TextChanged
+    Private Sub TextBox_TextChanged(sender As Object, e As EventArgs) Handles TextBox2.TextChanged, TextBox1.TextChanged
         Timer1.Stop()
         'タイマーカウントリセット
         TimerCount = 0
